@@ -219,7 +219,7 @@ Public Class Form1
             LoginTableAdapter1.UPDATEStatut(False, DATA1.Item(0, 0).Value, DATA1.Item(0, 0).Value)
             ConnexionsTableAdapter1.InsertConnexion(Today.ToShortDateString, Now.ToShortTimeString, LBL_Username.Text, "Normale", DATA1.Item(0, 0).Value, DATA1.Item(1, 0).Value)
             SessionsTableAdapter1.InsertSession(Today.ToShortDateString, Now.ToShortTimeString, time1.ToString, LBL_Username.Text, DATA1.Item(0, 0).Value, typedeco)
-            Me.Close()
+            End
         End If
 
 
