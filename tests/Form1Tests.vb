@@ -24,10 +24,14 @@ Public Class Form1Tests
         End Using
     End Function
 
+    Private Function Connexions() As String
+        Return Sql("SELECT group_concat(Type || '|' || ID || '|' || Poste || '|' || Utilisateur) FROM Connexions")
+    End Function
+
     ' What the end of a session leaves: seat 2's Statut, the Connexions types, and the Sessions row.
     Private Sub AssertSessionEnded(deconnexion As String)
         Assert.Equal("1,0", Sql("SELECT group_concat(Statut) FROM Licence"))
-        Assert.Equal("Connexion|2|Poste 2|testeur,Normale|2|Poste 2|testeur", Sql("SELECT group_concat(Type || '|' || ID || '|' || Poste || '|' || Utilisateur) FROM Connexions"))
+        Assert.Equal("Connexion|2|Poste 2|testeur,Normale|2|Poste 2|testeur", Connexions())
         Assert.Equal("testeur|2|" & deconnexion, Sql("SELECT group_concat(Utilisateur || '|' || ID || '|' || Deconnexion) FROM Sessions"))
     End Sub
 
@@ -41,7 +45,7 @@ Public Class Form1Tests
             Assert.True(form.BT_Termine.Visible)
             Assert.True(form.Timer1.Enabled)
             Assert.Equal("1,1", Sql("SELECT group_concat(Statut) FROM Licence"))
-            Assert.Equal("Connexion|2|Poste 2|testeur", Sql("SELECT group_concat(Type || '|' || ID || '|' || Poste || '|' || Utilisateur) FROM Connexions"))
+            Assert.Equal("Connexion|2|Poste 2|testeur", Connexions())
         End Using
     End Sub
 
