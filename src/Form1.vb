@@ -45,7 +45,8 @@ Public Class Form1
     Private Sub Timer1_Tick(sender As Object, e As System.EventArgs) Handles Timer1.Tick
 
         time1 += TimeSpan.FromSeconds(1) 'temps depuis lequel l'utilisateur est connecté,on l'affiche dans le label LBL_TpsSession
-        time2 += System.TimeSpan.FromSeconds(1)
+        ' time2 stands still while the prompt is open (Timer2 running), so no second prompt opens over it.
+        If Not Timer2.Enabled Then time2 += System.TimeSpan.FromSeconds(1)
         LBL_TpsSession.Text = time1.ToString
         LBL_Time2.Text = time2.ToString
         ' 0.25 min is 15 s. With one-second ticks, the prompt appears on the 16th tick.
@@ -62,17 +63,20 @@ Public Class Form1
         Try
             TopMost = True
 
-            ' Resetting before the box opens restarts the 15 s count.
+            ' Resetting before the box opens restarts the 15 s count, and each prompt gets its own 25 s.
             time2 = TimeSpan.Zero
+            timdeco = TimeSpan.Zero
             Timer2.Start()
             ' Timer2 keeps ticking while this modal box is open, because the box runs its own
-            ' message loop. That is what lets Timer2_Tick end the session when no one answers. The
-            ' reply is not read: either button goes on below and ends the session.
-            MsgBox("Toujours connecté ? ", (MsgBoxStyle.YesNo), "Vérification connexion")
+            ' message loop. That is what lets Timer2_Tick end the session when no one answers.
+            ' Yes keeps the session; No ends it.
+            Dim reponse As MsgBoxResult = MsgBox("Toujours connecté ? ", (MsgBoxStyle.YesNo), "Vérification connexion")
 
             Timer2.Stop()
-            BT_Termine.Text = "Terminer"
-            BT_Termine.PerformClick()
+            If reponse = MsgBoxResult.No Then
+                BT_Termine.Text = "Terminer"
+                BT_Termine.PerformClick()
+            End If
         Catch ex As Exception
             MsgBox(ex.ToString)
         End Try
@@ -211,9 +215,8 @@ Public Class Form1
 
     Private Sub Timer2_Tick(sender As Object, e As System.EventArgs) Handles Timer2.Tick
         timdeco += TimeSpan.FromSeconds(1)
-        ' timdeco only grows while a prompt is open, and nothing resets it, so the 25 s are
-        ' counted over all prompts together. typedeco True records the session as ended by
-        ' timeout.
+        ' timdeco only grows while a prompt is open; relance resets it for each prompt. typedeco
+        ' True records the session as ended by timeout.
         If timdeco > TimeSpan.FromSeconds(25) Then
             typedeco = True
             LoginTableAdapter1.UPDATEStatut(False, DATA1.Item(0, 0).Value, DATA1.Item(0, 0).Value)

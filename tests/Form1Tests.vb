@@ -74,22 +74,27 @@ Public Class Form1Tests
     End Sub
 
     <Fact>
-    Public Sub AnsweredPromptEndsTheSession()
+    Public Sub YesKeepsTheSessionAndNoEndsIt()
         Dim form As New AppliDEXT.Form1
         Dim watch As New Timer With {.Interval = 200}
-        Dim waited = 0
+        Dim waited = 0, open = 0, answers = 0
         AddHandler watch.Tick,
             Sub()
                 waited += 1
                 Dim prompt = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(box) box.Text = "Vérification connexion")
-                If prompt IsNot Nothing Then prompt.Controls.OfType(Of Button).First().PerformClick()
-                ' No prompt after 30 s: close the form, so the test fails instead of hanging.
-                If waited > 150 Then form.Close()
+                open = If(prompt Is Nothing, 0, open + 1)
+                ' Each prompt is answered after 15 s, 30 s over both: more than the 25 s of one timeout.
+                If open = 75 Then
+                    answers += 1
+                    prompt.Controls.OfType(Of Button).First(Function(button) button.Text = If(answers = 1, "Yes", "No")).PerformClick()
+                End If
+                ' No end after 90 s: close the form, so the test fails instead of hanging.
+                If waited > 450 Then form.Close()
             End Sub
         watch.Start()
         Application.Run(form)
         watch.Dispose()
-        Assert.InRange(waited, 75, 150)
+        Assert.Equal(2, answers)
         AssertSessionEnded("0")
     End Sub
 
