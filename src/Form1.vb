@@ -1,10 +1,9 @@
-Imports System.Runtime.InteropServices
 Public Class Form1
 
     Dim time1 As TimeSpan
 
-    Dim time2 As System.TimeSpan
-    Dim timdeco As System.TimeSpan
+    Dim time2 As TimeSpan
+    Dim timdeco As TimeSpan
     Dim nbdemande As Long
     Dim typedeco As Boolean
 
@@ -46,7 +45,7 @@ Public Class Form1
 
         time1 += TimeSpan.FromSeconds(1) 'temps depuis lequel l'utilisateur est connecté,on l'affiche dans le label LBL_TpsSession
         ' time2 stands still while the prompt is open (Timer2 running), so no second prompt opens over it.
-        If Not Timer2.Enabled Then time2 += System.TimeSpan.FromSeconds(1)
+        If Not Timer2.Enabled Then time2 += TimeSpan.FromSeconds(1)
         LBL_TpsSession.Text = time1.ToString
         LBL_Time2.Text = time2.ToString
         ' 0.25 min is 15 s. With one-second ticks, the prompt appears on the 16th tick.
@@ -70,7 +69,7 @@ Public Class Form1
             ' Timer2 keeps ticking while this modal box is open, because the box runs its own
             ' message loop. That is what lets Timer2_Tick end the session when no one answers.
             ' Yes keeps the session; No ends it.
-            Dim reponse As MsgBoxResult = MsgBox("Toujours connecté ? ", (MsgBoxStyle.YesNo), "Vérification connexion")
+            Dim reponse As MsgBoxResult = MsgBox("Toujours connecté ? ", MsgBoxStyle.YesNo, "Vérification connexion")
 
             Timer2.Stop()
             If reponse = MsgBoxResult.No Then
@@ -131,7 +130,7 @@ Public Class Form1
     End Sub
 
 
-    Private Declare Function DestroyWindow Lib "user32.dll" (ByVal hWnd As System.IntPtr) As Boolean
+    Private Declare Function DestroyWindow Lib "user32.dll" (ByVal hWnd As IntPtr) As Boolean
 
     Private Sub MySubDestroyWindow()
 
